@@ -329,3 +329,274 @@ Public Enum Authorisation1Code
     FSUM
     ILEV
 End Enum
+
+
+<System.CodeDom.Compiler.GeneratedCodeAttribute("xsd", "4.0.30319.33440"), _
+ System.SerializableAttribute(), _
+ System.Xml.Serialization.XmlTypeAttribute([Namespace]:="urn:iso:std:iso:20022:tech:xsd:pain.008.001.02"), _
+ System.Xml.Serialization.XmlRootAttribute("Document", [Namespace]:="urn:iso:std:iso:20022:tech:xsd:pain.008.001.02", IsNullable:=False)> _
+Partial Public Class Document
+    Public CstmrDrctDbtInitn As CustomerDirectDebitInitiationV02
+End Class
+
+<System.CodeDom.Compiler.GeneratedCodeAttribute("xsd", "4.0.30319.33440"), _
+ System.SerializableAttribute(), _
+ System.Xml.Serialization.XmlTypeAttribute([Namespace]:="urn:iso:std:iso:20022:tech:xsd:pain.008.001.02")> _
+Partial Public Class CustomerDirectDebitInitiationV02
+    Public GrpHdr As GroupHeader39
+    <System.Xml.Serialization.XmlElementAttribute("PmtInf")> Public PmtInf() As PaymentInstructionInformation4
+End Class
+
+<System.CodeDom.Compiler.GeneratedCodeAttribute("xsd", "4.0.30319.33440"), _
+ System.SerializableAttribute(), _
+ System.Xml.Serialization.XmlTypeAttribute([Namespace]:="urn:iso:std:iso:20022:tech:xsd:pain.008.001.02")> _
+Partial Public Class GroupHeader39
+    Public MsgId As String
+    Public CreDtTm As Date
+    Public NbOfTxs As String
+    Public CtrlSum As Decimal
+    <System.Xml.Serialization.XmlIgnoreAttribute()> Public CtrlSumSpecified As Boolean
+    Public InitgPty As PartyIdentification32
+End Class
+
+<System.CodeDom.Compiler.GeneratedCodeAttribute("xsd", "4.0.30319.33440"), _
+ System.SerializableAttribute(), _
+ System.Xml.Serialization.XmlTypeAttribute([Namespace]:="urn:iso:std:iso:20022:tech:xsd:pain.008.001.02")> _
+Partial Public Class PartyIdentification32
+    Public Nm As String
+    Public PstlAdr As PostalAddress6
+    Public Id As Party6Choice
+End Class
+
+<System.CodeDom.Compiler.GeneratedCodeAttribute("xsd", "4.0.30319.33440"), _
+ System.SerializableAttribute(), _
+ System.Xml.Serialization.XmlTypeAttribute([Namespace]:="urn:iso:std:iso:20022:tech:xsd:pain.008.001.02")> _
+Partial Public Class PostalAddress6
+    Public Ctry As String
+    <System.Xml.Serialization.XmlElementAttribute("AdrLine")> Public AdrLine() As String
+End Class
+
+<System.CodeDom.Compiler.GeneratedCodeAttribute("xsd", "4.0.30319.33440"), _
+ System.SerializableAttribute(), _
+ System.Xml.Serialization.XmlTypeAttribute([Namespace]:="urn:iso:std:iso:20022:tech:xsd:pain.008.001.02")> _
+Partial Public Class PaymentInstructionInformation4
+    Public PmtInfId As String
+    Public PmtMtd As PaymentMethod2Code
+    Public BtchBookg As Boolean
+    Public NbOfTxs As String
+    Public CtrlSum As Decimal
+    <System.Xml.Serialization.XmlIgnoreAttribute()> Public CtrlSumSpecified As Boolean
+    Public PmtTpInf As PaymentTypeInformation20
+    <System.Xml.Serialization.XmlElementAttribute(DataType:="date")> Public ReqdColltnDt As Date
+    Public Cdtr As PartyIdentification32
+    Public CdtrAcct As CashAccount16
+    Public CdtrAgt As BranchAndFinancialInstitutionIdentification4
+    Public UltmtCdtr As PartyIdentification32
+    Public ChrgBr As ChargeBearerType1Code
+    <System.Xml.Serialization.XmlElementAttribute("DrctDbtTxInf")> Public DrctDbtTxInf() As DirectDebitTransactionInformation9
+End Class
+
+<System.CodeDom.Compiler.GeneratedCodeAttribute("xsd", "4.0.30319.33440"), _
+ System.SerializableAttribute(), _
+ System.Xml.Serialization.XmlTypeAttribute([Namespace]:="urn:iso:std:iso:20022:tech:xsd:pain.008.001.02")> _
+Partial Public Class PaymentTypeInformation20
+    Public SvcLvl As ServiceLevel8Choice
+    Public LclInstrm As LocalInstrument2Choice
+    Public SeqTp As SequenceType1Code
+    <System.Xml.Serialization.XmlIgnoreAttribute()> Public SeqTpSpecified As Boolean
+End Class
+
+<System.CodeDom.Compiler.GeneratedCodeAttribute("xsd", "4.0.30319.33440"), _
+ System.SerializableAttribute(), _
+ System.Xml.Serialization.XmlTypeAttribute([Namespace]:="urn:iso:std:iso:20022:tech:xsd:pain.008.001.02")> _
+Partial Public Class ServiceLevel8Choice
+    <System.Xml.Serialization.XmlElementAttribute("Cd", GetType(String)), System.Xml.Serialization.XmlElementAttribute("Prtry", GetType(String)), System.Xml.Serialization.XmlChoiceIdentifierAttribute("ItemElementName")> Public Item As String
+    <System.Xml.Serialization.XmlIgnoreAttribute()> Public ItemElementName As ItemChoiceType4
+End Class
+
+<System.CodeDom.Compiler.GeneratedCodeAttribute("xsd", "4.0.30319.33440"), _
+ System.SerializableAttribute(), _
+ System.Xml.Serialization.XmlTypeAttribute([Namespace]:="urn:iso:std:iso:20022:tech:xsd:pain.008.001.02")> _
+Partial Public Class LocalInstrument2Choice
+    <System.Xml.Serialization.XmlElementAttribute("Cd", GetType(String)), System.Xml.Serialization.XmlElementAttribute("Prtry", GetType(String)), System.Xml.Serialization.XmlChoiceIdentifierAttribute("ItemElementName")> Public Item As String
+    <System.Xml.Serialization.XmlIgnoreAttribute()> Public ItemElementName As ItemChoiceType5
+End Class
+
+<System.CodeDom.Compiler.GeneratedCodeAttribute("xsd", "4.0.30319.33440"), _
+ System.SerializableAttribute(), _
+ System.Xml.Serialization.XmlTypeAttribute([Namespace]:="urn:iso:std:iso:20022:tech:xsd:pain.008.001.02")> _
+Partial Public Class CashAccount16
+    Public Id As AccountIdentification4Choice
+End Class
+
+<System.CodeDom.Compiler.GeneratedCodeAttribute("xsd", "4.0.30319.33440"), _
+ System.SerializableAttribute(), _
+ System.Xml.Serialization.XmlTypeAttribute([Namespace]:="urn:iso:std:iso:20022:tech:xsd:pain.008.001.02")> _
+Partial Public Class AccountIdentification4Choice
+    <System.Xml.Serialization.XmlElementAttribute("IBAN")> Public Item As String
+End Class
+
+<System.CodeDom.Compiler.GeneratedCodeAttribute("xsd", "4.0.30319.33440"), _
+ System.SerializableAttribute(), _
+ System.Xml.Serialization.XmlTypeAttribute([Namespace]:="urn:iso:std:iso:20022:tech:xsd:pain.008.001.02")> _
+Partial Public Class BranchAndFinancialInstitutionIdentification4
+    Public FinInstnId As FinancialInstitutionIdentification7
+End Class
+
+<System.CodeDom.Compiler.GeneratedCodeAttribute("xsd", "4.0.30319.33440"), _
+ System.SerializableAttribute(), _
+ System.Xml.Serialization.XmlTypeAttribute([Namespace]:="urn:iso:std:iso:20022:tech:xsd:pain.008.001.02")> _
+Partial Public Class FinancialInstitutionIdentification7
+    Public BIC As String
+End Class
+
+<System.CodeDom.Compiler.GeneratedCodeAttribute("xsd", "4.0.30319.33440"), _
+ System.SerializableAttribute(), _
+ System.Xml.Serialization.XmlTypeAttribute([Namespace]:="urn:iso:std:iso:20022:tech:xsd:pain.008.001.02")> _
+Partial Public Class DirectDebitTransactionInformation9
+    Public PmtId As PaymentIdentification1
+    Public InstdAmt As ActiveOrHistoricCurrencyAndAmount
+    Public DrctDbtTx As DirectDebitTransaction6
+    Public DbtrAgt As BranchAndFinancialInstitutionIdentification4
+    Public Dbtr As PartyIdentification32
+    Public DbtrAcct As CashAccount16
+    Public Purp As Purpose2Choice
+    Public RmtInf As RemittanceInformation5
+End Class
+
+<System.CodeDom.Compiler.GeneratedCodeAttribute("xsd", "4.0.30319.33440"), _
+ System.SerializableAttribute(), _
+ System.Xml.Serialization.XmlTypeAttribute([Namespace]:="urn:iso:std:iso:20022:tech:xsd:pain.008.001.02")> _
+Partial Public Class PaymentIdentification1
+    Public InstrId As String
+    Public EndToEndId As String
+End Class
+
+<System.CodeDom.Compiler.GeneratedCodeAttribute("xsd", "4.0.30319.33440"), _
+ System.SerializableAttribute(), _
+ System.Xml.Serialization.XmlTypeAttribute([Namespace]:="urn:iso:std:iso:20022:tech:xsd:pain.008.001.02")> _
+Partial Public Class ActiveOrHistoricCurrencyAndAmount
+    <System.Xml.Serialization.XmlAttributeAttribute()> Public Ccy As String
+    <System.Xml.Serialization.XmlTextAttribute()> Public Value As Decimal
+End Class
+
+<System.CodeDom.Compiler.GeneratedCodeAttribute("xsd", "4.0.30319.33440"), _
+ System.SerializableAttribute(), _
+ System.Xml.Serialization.XmlTypeAttribute([Namespace]:="urn:iso:std:iso:20022:tech:xsd:pain.008.001.02")> _
+Partial Public Class DirectDebitTransaction6
+    Public MndtRltdInf As MandateRelatedInformation6
+    Public CdtrSchmeId As PartyIdentification32
+End Class
+
+<System.CodeDom.Compiler.GeneratedCodeAttribute("xsd", "4.0.30319.33440"), _
+ System.SerializableAttribute(), _
+ System.Xml.Serialization.XmlTypeAttribute([Namespace]:="urn:iso:std:iso:20022:tech:xsd:pain.008.001.02")> _
+Partial Public Class MandateRelatedInformation6
+    Public MndtId As String
+    <System.Xml.Serialization.XmlElementAttribute(DataType:="date")> Public DtOfSgntr As Date
+    <System.Xml.Serialization.XmlIgnoreAttribute()> Public DtOfSgntrSpecified As Boolean
+End Class
+
+<System.CodeDom.Compiler.GeneratedCodeAttribute("xsd", "4.0.30319.33440"), _
+ System.SerializableAttribute(), _
+ System.Xml.Serialization.XmlTypeAttribute([Namespace]:="urn:iso:std:iso:20022:tech:xsd:pain.008.001.02")> _
+Partial Public Class Party6Choice
+    <System.Xml.Serialization.XmlElementAttribute("PrvtId")> Public Item As PersonIdentification5
+End Class
+
+<System.CodeDom.Compiler.GeneratedCodeAttribute("xsd", "4.0.30319.33440"), _
+ System.SerializableAttribute(), _
+ System.Xml.Serialization.XmlTypeAttribute([Namespace]:="urn:iso:std:iso:20022:tech:xsd:pain.008.001.02")> _
+Partial Public Class PersonIdentification5
+    <System.Xml.Serialization.XmlElementAttribute("Othr")> Public Othr() As GenericPersonIdentification1
+End Class
+
+<System.CodeDom.Compiler.GeneratedCodeAttribute("xsd", "4.0.30319.33440"), _
+ System.SerializableAttribute(), _
+ System.Xml.Serialization.XmlTypeAttribute([Namespace]:="urn:iso:std:iso:20022:tech:xsd:pain.008.001.02")> _
+Partial Public Class GenericPersonIdentification1
+    Public Id As String
+    Public SchmeNm As PersonIdentificationSchemeName1Choice
+End Class
+
+<System.CodeDom.Compiler.GeneratedCodeAttribute("xsd", "4.0.30319.33440"), _
+ System.SerializableAttribute(), _
+ System.Xml.Serialization.XmlTypeAttribute([Namespace]:="urn:iso:std:iso:20022:tech:xsd:pain.008.001.02")> _
+Partial Public Class PersonIdentificationSchemeName1Choice
+    <System.Xml.Serialization.XmlElementAttribute("Cd", GetType(String)), System.Xml.Serialization.XmlElementAttribute("Prtry", GetType(String)), System.Xml.Serialization.XmlChoiceIdentifierAttribute("ItemElementName")> Public Item As String
+    <System.Xml.Serialization.XmlIgnoreAttribute()> Public ItemElementName As ItemChoiceType1
+End Class
+
+<System.CodeDom.Compiler.GeneratedCodeAttribute("xsd", "4.0.30319.33440"), _
+ System.SerializableAttribute(), _
+ System.Xml.Serialization.XmlTypeAttribute([Namespace]:="urn:iso:std:iso:20022:tech:xsd:pain.008.001.02")> _
+Partial Public Class Purpose2Choice
+    <System.Xml.Serialization.XmlElementAttribute("Cd", GetType(String)), System.Xml.Serialization.XmlElementAttribute("Prtry", GetType(String)), System.Xml.Serialization.XmlChoiceIdentifierAttribute("ItemElementName")> Public Item As String
+    <System.Xml.Serialization.XmlIgnoreAttribute()> Public ItemElementName As ItemChoiceType8
+End Class
+
+<System.CodeDom.Compiler.GeneratedCodeAttribute("xsd", "4.0.30319.33440"), _
+ System.SerializableAttribute(), _
+ System.Xml.Serialization.XmlTypeAttribute([Namespace]:="urn:iso:std:iso:20022:tech:xsd:pain.008.001.02")> _
+Partial Public Class RemittanceInformation5
+    <System.Xml.Serialization.XmlElementAttribute("Ustrd")> Public Ustrd() As String
+End Class
+
+<System.CodeDom.Compiler.GeneratedCodeAttribute("xsd", "4.0.30319.33440"), _
+ System.SerializableAttribute(), _
+ System.Xml.Serialization.XmlTypeAttribute([Namespace]:="urn:iso:std:iso:20022:tech:xsd:pain.008.001.02")> _
+Public Enum SequenceType1Code
+    FRST
+    RCUR
+    FNAL
+    OOFF
+End Enum
+
+<System.CodeDom.Compiler.GeneratedCodeAttribute("xsd", "4.0.30319.33440"), _
+ System.SerializableAttribute(), _
+ System.Xml.Serialization.XmlTypeAttribute([Namespace]:="urn:iso:std:iso:20022:tech:xsd:pain.008.001.02")> _
+Public Enum PaymentMethod2Code
+    DD
+End Enum
+
+<System.CodeDom.Compiler.GeneratedCodeAttribute("xsd", "4.0.30319.33440"), _
+ System.SerializableAttribute(), _
+ System.Xml.Serialization.XmlTypeAttribute([Namespace]:="urn:iso:std:iso:20022:tech:xsd:pain.008.001.02")> _
+Public Enum ChargeBearerType1Code
+    DEBT
+    CRED
+    SHAR
+    SLEV
+End Enum
+
+<System.CodeDom.Compiler.GeneratedCodeAttribute("xsd", "4.0.30319.33440"), _
+ System.SerializableAttribute(), _
+ System.Xml.Serialization.XmlTypeAttribute([Namespace]:="urn:iso:std:iso:20022:tech:xsd:pain.008.001.02", IncludeInSchema:=False)> _
+Public Enum ItemChoiceType1
+    Cd
+    Prtry
+End Enum
+
+<System.CodeDom.Compiler.GeneratedCodeAttribute("xsd", "4.0.30319.33440"), _
+ System.SerializableAttribute(), _
+ System.Xml.Serialization.XmlTypeAttribute([Namespace]:="urn:iso:std:iso:20022:tech:xsd:pain.008.001.02", IncludeInSchema:=False)> _
+Public Enum ItemChoiceType4
+    Cd
+    Prtry
+End Enum
+
+<System.CodeDom.Compiler.GeneratedCodeAttribute("xsd", "4.0.30319.33440"), _
+ System.SerializableAttribute(), _
+ System.Xml.Serialization.XmlTypeAttribute([Namespace]:="urn:iso:std:iso:20022:tech:xsd:pain.008.001.02", IncludeInSchema:=False)> _
+Public Enum ItemChoiceType5
+    Cd
+    Prtry
+End Enum
+
+<System.CodeDom.Compiler.GeneratedCodeAttribute("xsd", "4.0.30319.33440"), _
+ System.SerializableAttribute(), _
+ System.Xml.Serialization.XmlTypeAttribute([Namespace]:="urn:iso:std:iso:20022:tech:xsd:pain.008.001.02", IncludeInSchema:=False)> _
+Public Enum ItemChoiceType8
+    Cd
+    Prtry
+End Enum
