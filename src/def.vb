@@ -21,7 +21,7 @@ Public Module def
     Public myConfig As Config
 
     Public Sub LoadConfig()
-        Using r As New System.IO.StreamReader(System.IO.Path.Combine(System.IO.Path.GetDirectoryName(GetType(Config).Assembly.Location), "extSyvoza.xml"))
+        Using r As New System.IO.StreamReader(System.IO.Path.Combine(System.IO.Path.GetDirectoryName(New Uri(GetType(Config).Assembly.CodeBase).LocalPath), "extSyvoza.xml"))
             myConfig = CType(New System.Xml.Serialization.XmlSerializer(GetType(Config)).Deserialize(r), Config)
         End Using
     End Sub
