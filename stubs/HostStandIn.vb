@@ -20,7 +20,7 @@ Namespace Syvoza
                 Console.WriteLine("Usage: Syvoza.exe GenererFactures|GenererFacturesMail|GenererSEPA")
                 Return 2
             End If
-            Directory.CreateDirectory(slBase.cMailSend.PickupDirectory)
+            If slBase.cMailSend.CheckMailConfigFilled() Then Directory.CreateDirectory(slBase.cMailSend.PickupDirectory)
             Dim ext = Reflection.Assembly.LoadFrom(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "extSyvoza.dll"))
             Try
                 ext.GetType("extSyvoza.Demarrage").GetMethod(args(0)).Invoke(Nothing, Nothing)
@@ -60,7 +60,7 @@ Namespace Syvoza.slTools
                 If line Is Nothing OrElse line.Trim.ToLower = "a" Then Return False
                 If line.Trim = "" Then Return True
                 Dim d As Date
-                If Date.TryParseExact(line.Trim, "dd/MM/yyyy", Nothing, Globalization.DateTimeStyles.None, d) Then
+                If Date.TryParseExact(line.Trim, "dd/MM/yyyy", Globalization.CultureInfo.InvariantCulture, Globalization.DateTimeStyles.None, d) Then
                     value = d
                     Return True
                 End If

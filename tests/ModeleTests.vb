@@ -4,18 +4,18 @@ Public Class ModeleTests
     Public Sub Les_liens_gardent_les_deux_bouts_en_accord()
         Dim bon As New LivraisonRetour With {.id = 4}
         Dim ligne As New LigneLivr
-        ligne.LivraisonRetour = bon
-        Assert.Same(ligne, bon.LigneLivrs.Single)
+        bon.LigneLivrs.Add(ligne)
+        Assert.Same(bon, ligne.LivraisonRetour)
         Assert.Equal(4, ligne.idLivr)
-        bon.LigneLivrs.Remove(ligne)
-        Assert.Null(ligne.LivraisonRetour)
+        ligne.LivraisonRetour = Nothing
+        Assert.Empty(bon.LigneLivrs)
 
         Dim pays As New Pays With {.id = 33}
         Dim client As New Client
-        pays.Client.Add(client)
-        Assert.Same(pays, client.Pays)
+        client.Pays = pays
+        Assert.Same(client, pays.Client.Single)
         Assert.Equal(33, client.idPays)
-        client.Pays = Nothing
-        Assert.Empty(pays.Client)
+        pays.Client.Remove(client)
+        Assert.Null(client.Pays)
     End Sub
 End Class

@@ -30,7 +30,7 @@ Public Class SEPATests
         Dim entete As XElement = doc.Descendants(ns + "GrpHdr").Single
         Assert.Equal("2 75.64", lire(entete, "NbOfTxs") & " " & lire(entete, "CtrlSum"))
         Dim attendu = {"FRST 1 40.00 40.00 FR766 BIC6 ++SOLDur", "RCUR 1 35.64 35.64 FR769 BIC9 ++SOLDup"}
-        Assert.Equal(attendu, doc.Descendants(ns + "PmtInf").Select(Function(lot) String.Join(" ", {"SeqTp", "NbOfTxs", "CtrlSum", "InstdAmt", "IBAN", "BIC", "MndtId"}.Select(Function(nom) lire(lot.Element(ns + "DrctDbtTxInf").Parent, If(nom = "IBAN", "DbtrAcct", If(nom = "BIC", "DbtrAgt", nom))).Trim))))
+        Assert.Equal(attendu, doc.Descendants(ns + "PmtInf").Select(Function(lot) String.Join(" ", {"SeqTp", "NbOfTxs", "CtrlSum", "InstdAmt", "DbtrAcct", "DbtrAgt", "MndtId"}.Select(Function(nom) lire(lot, nom)))))
         Assert.All(doc.Descendants(ns + "ReqdColltnDt"), Sub(d) Assert.Equal(echeance.ToString("yyyy-MM-dd"), d.Value))
     End Sub
 
