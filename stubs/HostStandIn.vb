@@ -3,7 +3,6 @@
 ' and read standard input, mail goes to a pickup folder, the invoice renderer writes a placeholder.
 Imports System.Configuration
 Imports System.IO
-Imports System.Windows.Forms
 Imports Npgsql
 
 Namespace Syvoza
