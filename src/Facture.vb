@@ -45,7 +45,7 @@ Friend Class Facture
 				' A null typeTVA makes this comparison Nothing, so the Else branch applies and no
 				' VAT is charged.
 				If typeTVA = 0 Then
-					Return CMoney(MontantHT * gTvaMgr.GetBaseTva)
+					Return CMoney(MontantHT * gTvaMgr.GetBaseTva * (1 - remise / 100) * (1 - escompte / 100) * (1 + taxeP / 100))
 				Else
 					Return 0
 				End If
@@ -88,7 +88,7 @@ Friend Class Facture
 
 		Dim suivi As New slTools.frmExtendedMessage
 		Dim stat As New slTools.frmStatus
-		suivi.AddLineFormat("Début de la génération: {0:hh:mm}", Now)
+		suivi.AddLineFormat("Début de la génération: {0:HH:mm}", Now)
 
 		Using dc As New dcLivrDataContext(Syvoza.slConnect.defs.gDBConfigMgr.cxString)
 			Try
@@ -220,7 +220,7 @@ Friend Class Facture
 				Throw New slTools.cTools.SyvozaException("Erreur de création des factures", ex)
 			Finally
 				stat.Hide()
-				suivi.AddLineFormat("Fin de la génération: {0:hh:mm}", Now)
+				suivi.AddLineFormat("Fin de la génération: {0:HH:mm}", Now)
 				suivi.ShowDialog("Résultat de la génération des factures", "")
 			End Try
 

@@ -19,8 +19,8 @@ Public Class FactureTests
 
         Using db As New dcLivrDataContext(Syvoza.slConnect.defs.gDBConfigMgr.cxString)
             Dim factures = db.FactureAvoirs.Where(Function(f) f.id <> deja.id).OrderBy(Function(f) f.id).ToList
-            ' Dupont: HT 2 x 50 x 1, TVA 20 %, TTC 100 x 1.2 x 0.9 x 0.98 x 1.01; Martin (typeTVA null): HT 3 x 10 x 0.5, no VAT, TTC 15 x 0.9 x 0.98 x 1.01.
-            Assert.Equal({"5 100.00 20.00 106.90 True Prélèvement 1", "5 15.00 0.00 13.36 False Chèque 0"},
+            ' Dupont: HT 2 x 50 x 1, TVA 100 x 0.2 x 0.9 x 0.98 x 1.01, TTC 100 x 1.2 x 0.9 x 0.98 x 1.01; Martin (typeTVA null): HT 3 x 10 x 0.5, no VAT, TTC 15 x 0.9 x 0.98 x 1.01.
+            Assert.Equal({"5 100.00 17.82 106.90 True Prélèvement 1", "5 15.00 0.00 13.36 False Chèque 0"},
                          factures.Select(Function(f) String.Join(" ", f.type, f.montantHT, f.montantTVA1, f.montant, f.ech, f.modeRegl, f.etat)))
             For Each f In factures
                 Dim copie As LivraisonRetour = db.LivraisonRetours.Single(Function(l) l.idFact = f.id)
