@@ -79,8 +79,7 @@ Friend Class Facture
 	Private Shared _modesRegl As Dictionary(Of Integer, String)
 
 	Public Shared Sub Generate(Optional SendMail As Boolean = False)
-		Dim mailNonConf As Boolean = Not cMailSend.CheckMailConfigFilled()
-		If mailNonConf Then
+		If Not cMailSend.CheckMailConfigFilled() Then
 			slTools.SyvozaMessage.Show("Vérifiez que vos paramètres de mail ont bien été renseignés", "Attention")
 			Exit Sub
 		End If
@@ -108,7 +107,7 @@ Friend Class Facture
 				Application.DoEvents()
 				For Each elem In liste
 					nb += 1
-					stat.Progress = (nb / CDbl(liste.Count)) * 100
+					stat.Progress = nb / liste.Count * 100
 					Dim idBonNew As Integer
 					' This duplicates the model note and returns the new note's id through
 					' idBonNew.
@@ -134,7 +133,7 @@ Friend Class Facture
 				Application.DoEvents()
 				For Each elem In liste
 					nb += 1
-					stat.Progress = (nb / CDbl(liste.Count)) * 100
+					stat.Progress = nb / liste.Count * 100
 					dc.UpdateBL(elem.idBL, elem.fact.id, "")
 
 					If elem.isPrelevement Then
@@ -170,7 +169,7 @@ Friend Class Facture
 					Application.DoEvents()
 					For Each elem In liste
 						nb += 1
-						stat.Progress = (nb / CDbl(liste.Count)) * 100
+						stat.Progress = nb / liste.Count * 100
 
 						elem.fileName = String.Format("{0}\Syvoza_{1}_{2}.pdf", tmpdir, trimestre, elem.fact.numero)
 
@@ -196,7 +195,7 @@ Friend Class Facture
 					Application.DoEvents()
 					For Each elem In liste
 						nb += 1
-						stat.Progress = (nb / CDbl(liste.Count)) * 100
+						stat.Progress = nb / liste.Count * 100
 						If Not String.IsNullOrEmpty(elem.email) Then
 							Try
 								cMailSend.SendMail(elem.email, sujet, myConfig.MessageContent, elem.fileName, myConfig.CopyTo, False)
