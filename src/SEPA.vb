@@ -12,7 +12,7 @@ Class SEPA
         Public ICS As String
         Public IBAN As String
         Public BIC As String
-        Public FRST As String
+        Public sequenceType As String
         Public dateMandat As Date
         Public RUM As String
     End Class
@@ -85,7 +85,7 @@ Class SEPA
                             Try
                                 debitLines.Add(New debitLine With {
                                 .BIC = dico(ech.idFourn).BIC,
-                                .FRST = IIf(dico(ech.idFourn).typeMandat = 0, "RCUR", "FRST"),
+                                .sequenceType = IIf(dico(ech.idFourn).typeMandat = 0, "RCUR", "FRST"),
                                 .IBAN = dico(ech.idFourn).IBAN,
                                 .ICS = def.myConfig.NumEmeteur,
                                 .montant = ech.e.montant,
@@ -109,17 +109,16 @@ Class SEPA
     End Sub
 
     Private Shared Sub CreateXML(ByVal fileName As String)
-        ' This counts transactions across all batches. It must equal the sum of the batches'
-        ' NbOfTxs.
-        Dim cntr As Integer = debitLines.Count
         Dim Root As New Document()
         Dim custInit As New CustomerDirectDebitInitiationV02()
         Root.CstmrDrctDbtInitn = custInit
 
+        ' The header's NbOfTxs counts transactions across all batches, so it must equal the sum of
+        ' the batches' NbOfTxs.
         Dim grpHdr As New GroupHeader39() With {
             .MsgId = String.Format("REF {0:yyyyMMdd_HHmmss}", Now),
             .CreDtTm = Now,
-            .NbOfTxs = cntr,
+            .NbOfTxs = debitLines.Count,
             .InitgPty = New PartyIdentification32() With {
                 .Nm = def.myConfig.Societe
             }
@@ -127,11 +126,10 @@ Class SEPA
 
         Dim paymentInstructionList As New List(Of PaymentInstructionInformation4)
         For Each seqType As SequenceType1Code In System.Enum.GetValues(GetType(SequenceType1Code))
-            ' FRST holds a SequenceType1Code name as text. Only sequence types that have at least
-            ' one debit get a payment block, and the blocks follow the enum's declaration order.
-            If debitLines.Exists(Function(d As debitLine) d.FRST = seqType.ToString) Then
-                Dim pmtInfo As PaymentInstructionInformation4 = ProcessPaymentInfo(seqType)
-                paymentInstructionList.Add(pmtInfo)
+            ' sequenceType holds a SequenceType1Code name as text. Only sequence types that have at
+            ' least one debit get a payment block, and the blocks follow the enum's declaration order.
+            If debitLines.Exists(Function(d As debitLine) d.sequenceType = seqType.ToString) Then
+                paymentInstructionList.Add(ProcessPaymentInfo(seqType))
             End If
         Next
 
@@ -154,7 +152,7 @@ Class SEPA
     Private Shared Function ProcessPaymentInfo(ByVal seqTypeCode As SequenceType1Code) As PaymentInstructionInformation4
         ' This is a deferred query over the shared list. It is enumerated once for NbOfTxs and
         ' again in the loop, giving the same lines both times.
-        Dim slctDebitLines As IEnumerable(Of debitLine) = From d As debitLine In debitLines Where d.FRST = seqTypeCode.ToString
+        Dim slctDebitLines As IEnumerable(Of debitLine) = From d As debitLine In debitLines Where d.sequenceType = seqTypeCode.ToString
         Dim pmtInf As New PaymentInstructionInformation4()
         Dim ctrlSum As Decimal = 0
 
